@@ -176,23 +176,23 @@ L0:
         FirmwareFiles.Fpga = Nothing
         FirmwareFiles.PackageID = Nothing
         FirmwareFiles.RFE2P = Nothing
-        With Main.CheckBoxBootLoader
+        With Main_Renamed.CheckBoxBootLoader
             .CheckState = CheckState.Unchecked
             .Enabled = False
         End With
-        With Main.CheckBoxDSP
+        With Main_Renamed.CheckBoxDSP
             .CheckState = CheckState.Unchecked
             .Enabled = False
         End With
-        With Main.CheckBoxEEPROM
+        With Main_Renamed.CheckBoxEEPROM
             .CheckState = CheckState.Unchecked
             .Enabled = False
         End With
-        With Main.CheckBoxCPU
+        With Main_Renamed.CheckBoxCPU
             .CheckState = CheckState.Unchecked
             .Enabled = False
         End With
-        With Main.CheckBoxRFE2P
+        With Main_Renamed.CheckBoxRFE2P
             .CheckState = CheckState.Unchecked
             .Enabled = False
         End With
@@ -206,7 +206,9 @@ L0:
                     If (tmpFileName.ToUpper.Contains(STR_CPU) Or tmpFileName.ToUpper.Contains(STR_CPU2)) And tmpFileName.ToUpper.Contains(STR_CPU_EXT) Then
                         FirmwareFiles.Cpu = tmpFileName
                     ElseIf (tmpFileName.ToUpper.Contains(STR_DSP)) And tmpFileName.ToUpper.Contains(STR_DSP_EXT) Then
+                        FirmwareFiles.Dsp = tmpFileName
                     ElseIf (tmpFileName.ToUpper.Contains(STR_FPGA)) And tmpFileName.ToUpper.Contains(STR_FPGA_EXT) Then
+                        FirmwareFiles.Fpga = tmpFileName
                     ElseIf tmpFileName.ToUpper.Contains(STR_EEPROM) And tmpFileName.ToUpper.Contains(STR_EEPROM_EXT) Then
                     ElseIf tmpFileName.ToUpper.Contains(STR_PACKID) And tmpFileName.ToUpper.Contains(STR_PACKID_EXT) Then
                         FirmwareFiles.PackageID = tmpFileName
@@ -223,19 +225,19 @@ L0:
             If fncFileOpenPID(FirmwareFiles.PackageID) Then
                 tmpReturn = True
                 If FirmwareFiles.Cpu IsNot Nothing Then
-                    With Main.CheckBoxCPU
+                    With Main_Renamed.CheckBoxCPU
                         .CheckState = CheckState.Checked
                         .Enabled = True
                     End With
                     ' The boot loader option becomes available together with a CPU image, but it
                     ' is left unchecked.
-                    With Main.CheckBoxBootLoader
+                    With Main_Renamed.CheckBoxBootLoader
                         .CheckState = CheckState.Unchecked
                         .Enabled = True
                     End With
                 End If
                 If FirmwareFiles.Eeprom IsNot Nothing Then
-                    With Main.CheckBoxEEPROM
+                    With Main_Renamed.CheckBoxEEPROM
                         .CheckState = CheckState.Checked
                         .Enabled = True
                     End With
@@ -257,11 +259,11 @@ L0:
                             If tmpCheckBack_START And tmpCheckBack_END Then Exit For
                         Next
                         If tmpCheckBack_START And tmpCheckBack_END Then
-                            With Main.CheckBoxRFE2P
+                            With Main_Renamed.CheckBoxRFE2P
                                 .CheckState = CheckState.Checked
                                 .Enabled = True
                             End With
-                            With Main
+                            With Main_Renamed
                                 ' For example, &H1A0 is shown as "0x01A0".
                                 .labRFE2PStart.Text = "0x" + String.Format("{0:x4}", SizeRFE2P.SectorStartAddress).ToUpper
                                 .labRFE2PEnd.Text = "0x" + String.Format("{0:x4}", SizeRFE2P.SectorEndAddress).ToUpper
@@ -280,9 +282,9 @@ L0:
         Dim tmpFn1 As String
         Dim tmpFName2() As String
         Dim tmpFn2 As String
-        ' The file's extension is swapped for "txt". For example, C:\pkg\a_CPU_.srec gives
-        ' AppFolder\SEND_a_CPU_.txt.
-        tmpFName1 = tmpStr.Split("\")
+        ' The file's extension is swapped for "txt". For example, C:\pkg\a_CPU_.srec (or
+        ' /pkg/a_CPU_.srec) gives AppFolder\SEND_a_CPU_.txt.
+        tmpFName1 = tmpStr.Split("\"c, "/"c)
         tmpFn1 = tmpFName1(UBound(tmpFName1))
         tmpFName2 = tmpFn1.Split(".")
         tmpFn2 = tmpFName2(UBound(tmpFName2))
@@ -356,10 +358,11 @@ L0:
         Dim sis As Integer
         sis = 0
 
-        ' Only the channel-plan range and the checksums are reset for each file. Other settings
-        ' keep their earlier values when a key is absent.
+        ' The channel-plan range, the CPU sector table and the checksums are reset for each file.
+        ' Other settings keep their earlier values when a key is absent.
         SizeRFE2P.SectorEndAddress = 0
         SizeRFE2P.SectorStartAddress = 0
+        SizeCpu.Sector = Nothing
 
         SizeFpga.Checksum = &H70000
         SizeFpga.ChecksumAns = &H70000
