@@ -17,7 +17,8 @@ Partial Friend Class Main_Renamed
 
     ''' <summary>
     ''' Accepts a single dropped folder. It selects the first port whose PID appears in the
-    ''' upper-cased package ID. If no port matches, Go and Read keep their earlier enabled state.
+    ''' upper-cased package ID. Go and Read are disabled first, so they end up enabled only when a
+    ''' port matches.
     ''' </summary>
     Private Sub Main_Renamed_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Dim s() As String
@@ -26,6 +27,8 @@ Partial Friend Class Main_Renamed
 
         If s.Length = 1 Then
             FolderName = s(0)
+            ButtonGo.Enabled = False
+            ButtonRead.Enabled = False
             If CheckPackageFolder(FolderName) = True Then
                 If DWLPort IsNot Nothing Then
                     For i = 0 To UBound(DWLPort)
@@ -143,10 +146,11 @@ Partial Friend Class Main_Renamed
 
 	''' <summary>
 	''' SerialPort raises this event on a thread-pool thread, so RxBuffer and RxReceivedCount are
-	''' shared with code on the UI thread. Under Option Strict Off, a non-zero BytesToRead counts as
+	''' shared with code on the UI thread. Under Mono, which never raises it, basComm's wait loop
+	''' calls it. Under Option Strict Off, a non-zero BytesToRead counts as
 	''' True.
 	''' </summary>
-	Private Sub SerialPort1_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
+	Friend Sub SerialPort1_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
 		If SerialPort1.IsOpen Then
 			Do While SerialPort1.BytesToRead
 				' Bytes are stored only while RxReceivedCount is within RxBuffer.
@@ -522,7 +526,7 @@ Partial Friend Class Main_Renamed
 
     ''' <summary>
     ''' Ctrl and a double-click toggles debug mode. Leaving it enables each box only when its
-    ''' firmware file exists. The boot loader box is keyed to Fpga, not Cpu.
+    ''' firmware file exists; the boot loader box, like CheckPackageFolder, is keyed to Cpu.
     ''' </summary>
     Private Sub LabelFolderName_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LabelFolderName.MouseDoubleClick
         If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
@@ -545,7 +549,7 @@ Partial Friend Class Main_Renamed
                 Else
                     CheckBoxCPU.Enabled = False
                 End If
-                If FirmwareFiles.Fpga IsNot Nothing Then
+                If FirmwareFiles.Cpu IsNot Nothing Then
                     CheckBoxBootLoader.Enabled = True
                 Else
                     CheckBoxBootLoader.Enabled = False
@@ -580,7 +584,7 @@ Partial Friend Class Main_Renamed
         '2013.12.02
         '   - Append "Read Questio Massage".
 
-        If SubMsg(MSG.PREMIT_READ, "") = MsgBoxResult.Cancel Then
+        If SubMsg(MSG.PREMIT_READ, "") = MsgBoxResult.No Then
             Exit Sub
         End If
 
