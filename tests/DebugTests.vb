@@ -6,13 +6,11 @@ Public Class DebugTests
     ''' Loads the test package and switches debug mode on, as Ctrl and a double-click on the folder
     ''' label do.
     ''' </summary>
-    Private Shared Function OpenInDebugMode() As Main_Renamed
-        Dim Main As Main_Renamed = OpenMain()
+    Private Shared Sub LoadInDebugMode(Main As Main_Renamed)
         SelectFolder(Main, PackageFolder)
         DebugMode = True
         Main.ButtonRead.Visible = True
-        Return Main
-    End Function
+    End Sub
 
     Private Shared Function DataLines(FileName As String) As String()
         Return File.ReadAllLines(FileName).Where(Function(Line) Line.Contains(" : ")).ToArray
@@ -21,50 +19,41 @@ Public Class DebugTests
     <Fact>
     Public Sub ReadAfterWriteSavesWhatWasWritten()
         Using Unit As New Device
-            OnUiThread(Sub()
-                           Using Dialogs As New DialogAnswers
-                               Dim Main As Main_Renamed = OpenInDebugMode()
-                               Main.CheckBoxBootLoader.Checked = True
-                               Main.ButtonGo.PerformClick()
-                               Main.ButtonRead.PerformClick()
-                               Assert.StartsWith("Read rom data is complete.", Dialogs.Messages.Last)
-                               Assert.Equal(DataLines("SEND_TEST_CPU_V1.txt"), DataLines("READ_TEST_CPU_V1.txt"))
-                               Assert.True(File.Exists("READ_TEST_FPGA_V1.txt"))
-                               Main.Close()
-                           End Using
-                       End Sub)
+            WithMain(Sub(Main, Dialogs)
+                         LoadInDebugMode(Main)
+                         Main.CheckBoxBootLoader.Checked = True
+                         Main.ButtonGo.PerformClick()
+                         Main.ButtonRead.PerformClick()
+                         Assert.StartsWith("Read rom data is complete.", Dialogs.Messages.Last)
+                         Assert.Equal(DataLines("SEND_TEST_CPU_V1.txt"), DataLines("READ_TEST_CPU_V1.txt"))
+                         Assert.True(File.Exists("READ_TEST_FPGA_V1.txt"))
+                     End Sub)
         End Using
     End Sub
 
     <Fact>
     Public Sub AnsweringNoReadsNothing()
         Using Unit As New Device
-            OnUiThread(Sub()
-                           Using Dialogs As New DialogAnswers With {.Answer = DialogResult.No}
-                               Dim Main As Main_Renamed = OpenInDebugMode()
-                               Main.ButtonRead.PerformClick()
-                               Assert.Equal({"Are you sure you want to read checked rom data?"}, Dialogs.Messages)
-                               Assert.Empty(Directory.GetFiles(".", "READ_*"))
-                               Main.Close()
-                           End Using
-                       End Sub)
+            WithMain(Sub(Main, Dialogs)
+                         LoadInDebugMode(Main)
+                         Main.ButtonRead.PerformClick()
+                         Assert.Equal({"Are you sure you want to read checked rom data?"}, Dialogs.Messages)
+                         Assert.Empty(Directory.GetFiles(".", "READ_*"))
+                     End Sub, DialogResult.No)
         End Using
     End Sub
 
     <Fact>
     Public Sub DebugWriteLogsItsFrames()
         Using Unit As New Device
-            OnUiThread(Sub()
-                           Using Dialogs As New DialogAnswers
-                               Dim Main As Main_Renamed = OpenInDebugMode()
-                               Main.ButtonGo.PerformClick()
-                               Dim Log() As String = File.ReadAllLines(Directory.GetFiles(".", "COMLOG_*").Single)
-                               Assert.Contains("TX 41 00 00 00 00 00 00 00 41", Log)
-                               Assert.Contains("RX 06", Log)
-                               Assert.Contains("TX 57 03 00 00 00 10 00 10 07 08 09 0A 0B 0C 0D 0E 0F 10 11 12 13 14 15 16 62", Log)
-                               Main.Close()
-                           End Using
-                       End Sub)
+            WithMain(Sub(Main, Dialogs)
+                         LoadInDebugMode(Main)
+                         Main.ButtonGo.PerformClick()
+                         Dim Log() As String = File.ReadAllLines(Directory.GetFiles(".", "COMLOG_*").Single)
+                         Assert.Contains("TX 41 00 00 00 00 00 00 00 41", Log)
+                         Assert.Contains("RX 06", Log)
+                         Assert.Contains("TX 57 03 00 00 00 10 00 10 07 08 09 0A 0B 0C 0D 0E 0F 10 11 12 13 14 15 16 62", Log)
+                     End Sub)
         End Using
     End Sub
 

@@ -40,18 +40,23 @@ Friend Module Harness
     End Sub
 
     ''' <summary>
-    ''' Opens the main window, as the program's start does, in a fresh working folder.
+    ''' Runs Body on the UI thread with the main window open, as the program's start opens it, in a
+    ''' fresh working folder, and its dialogs answered.
     ''' </summary>
-    Public Function OpenMain() As Main_Renamed
-        Dim Folder As String = Path.Combine(WorkFolder, Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(Folder)
-        Directory.SetCurrentDirectory(Folder)
-        DebugMode = False
-        Dim Main As Main_Renamed = WelroLia.My.MyProject.Forms.Main_Renamed
-        Main.Show()
-        Application.DoEvents()
-        Return Main
-    End Function
+    Public Sub WithMain(Body As Action(Of Main_Renamed, DialogAnswers), Optional Answer As DialogResult = DialogResult.Yes)
+        OnUiThread(Sub()
+                       Dim Folder As String = Path.Combine(WorkFolder, Guid.NewGuid.ToString("N"))
+                       Directory.CreateDirectory(Folder)
+                       Directory.SetCurrentDirectory(Folder)
+                       DebugMode = False
+                       Using Dialogs As New DialogAnswers With {.Answer = Answer}
+                           Dim Main As Main_Renamed = WelroLia.My.MyProject.Forms.Main_Renamed
+                           Main.Show()
+                           Body(Main, Dialogs)
+                           Main.Close()
+                       End Using
+                   End Sub)
+    End Sub
 
     ''' <summary>
     ''' Chooses Folder with Folder Select, answering the folder dialog with OK.

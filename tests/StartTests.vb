@@ -5,12 +5,10 @@ Public Class StartTests
     <Fact>
     Public Sub StartListsTheUnitsPortWithItsPid()
         Using Unit As New Device
-            OnUiThread(Sub()
-                           Dim Main As Main_Renamed = OpenMain()
-                           Assert.Equal(PortPath & "  [PID_6015]", Main.PortNumber.Text)
-                           Assert.True(Main.PortNumber.Enabled)
-                           Main.Close()
-                       End Sub)
+            WithMain(Sub(Main, Dialogs)
+                         Assert.Equal(PortPath & "  [PID_6015]", Main.PortNumber.Text)
+                         Assert.True(Main.PortNumber.Enabled)
+                     End Sub)
         End Using
     End Sub
 

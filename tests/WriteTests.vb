@@ -10,16 +10,12 @@ Public Class WriteTests
     ''' </summary>
     Private Shared Function Write(Optional BootArea As Boolean = False) As List(Of String)
         Dim Messages As List(Of String) = Nothing
-        OnUiThread(Sub()
-                       Using Dialogs As New DialogAnswers
-                           Dim Main As Main_Renamed = OpenMain()
-                           SelectFolder(Main, PackageFolder)
-                           Main.CheckBoxBootLoader.Checked = BootArea
-                           Main.ButtonGo.PerformClick()
-                           Messages = Dialogs.Messages
-                           Main.Close()
-                       End Using
-                   End Sub)
+        WithMain(Sub(Main, Dialogs)
+                     SelectFolder(Main, PackageFolder)
+                     Main.CheckBoxBootLoader.Checked = BootArea
+                     Main.ButtonGo.PerformClick()
+                     Messages = Dialogs.Messages
+                 End Sub)
         Return Messages
     End Function
 
@@ -61,33 +57,25 @@ Public Class WriteTests
     <Fact>
     Public Sub AReadBackThatDiffersFromHexTableIsAVerifyError()
         Using Unit As New Device
-            OnUiThread(Sub()
-                           Using Dialogs As New DialogAnswers
-                               Dim Main As Main_Renamed = OpenMain()
-                               SelectFolder(Main, PackageFolder)
-                               Assert.True(subWriteE2P())
-                               HexTable.Rows(2)("5") = "00"
-                               Assert.False(subReadE2P())
-                               Assert.Equal({"Verify error are detected."}, Dialogs.Messages)
-                               Main.Close()
-                           End Using
-                       End Sub)
+            WithMain(Sub(Main, Dialogs)
+                         SelectFolder(Main, PackageFolder)
+                         Assert.True(subWriteE2P())
+                         HexTable.Rows(2)("5") = "00"
+                         Assert.False(subReadE2P())
+                         Assert.Equal({"Verify error are detected."}, Dialogs.Messages)
+                     End Sub)
         End Using
     End Sub
 
     <Fact>
     Public Sub APortThatCannotBeOpenedFailsAfterThreeTries()
         Using Unit As New Device
-            OnUiThread(Sub()
-                           Using Dialogs As New DialogAnswers
-                               Dim Main As Main_Renamed = OpenMain()
-                               DWLPort(0).PortNo = Path.Combine(WorkFolder, "missing")
-                               Assert.False(subEnterBootLoader())
-                               Assert.Equal({"A port of the proposed name does not exist."}, Dialogs.Messages)
-                               Assert.Equal(3, PortOpenRetry)
-                               Main.Close()
-                           End Using
-                       End Sub)
+            WithMain(Sub(Main, Dialogs)
+                         DWLPort(0).PortNo = Path.Combine(WorkFolder, "missing")
+                         Assert.False(subEnterBootLoader())
+                         Assert.Equal({"A port of the proposed name does not exist."}, Dialogs.Messages)
+                         Assert.Equal(3, PortOpenRetry)
+                     End Sub)
         End Using
     End Sub
 
