@@ -147,8 +147,7 @@ Partial Friend Class Main_Renamed
 	''' <summary>
 	''' SerialPort raises this event on a thread-pool thread, so RxBuffer and RxReceivedCount are
 	''' shared with code on the UI thread. Under Mono, which never raises it, basComm's wait loop
-	''' calls it. Under Option Strict Off, a non-zero BytesToRead counts as
-	''' True.
+	''' calls it. Under Option Strict Off, a non-zero BytesToRead counts as True.
 	''' </summary>
 	Friend Sub SerialPort1_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
 		If SerialPort1.IsOpen Then
