@@ -590,7 +590,7 @@ Partial Friend Class Main_Renamed
         If DebugMode = True Then
             subCommunicationLogWrite(LOG_TYPE.MAKE_NEW_FILE, Date.Now.ToString)
         End If
-        For j = 0 To UBound(allControl)
+        For j = UBound(allControl) To 0 Step -1
             stat(j) = allControl(j).Enabled
             allControl(j).Enabled = False
         Next

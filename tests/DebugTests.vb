@@ -27,6 +27,7 @@ Public Class DebugTests
                          Assert.StartsWith("Read rom data is complete.", Dialogs.Messages.Last)
                          Assert.Equal(DataLines("SEND_TEST_CPU_V1.txt"), DataLines("READ_TEST_CPU_V1.txt"))
                          Assert.True(File.Exists("READ_TEST_FPGA_V1.txt"))
+                         Assert.True(Main.CheckBoxCPU.Enabled)
                      End Sub)
         End Using
     End Sub
