@@ -152,9 +152,10 @@ Partial Friend Class Main_Renamed
 	Friend Sub SerialPort1_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
 		If SerialPort1.IsOpen Then
 			Do While SerialPort1.BytesToRead
-				' Bytes are stored only while RxReceivedCount is within RxBuffer.
+				' Every byte is read; it is stored only while RxReceivedCount is within RxBuffer.
+				Dim RxByte As Byte = CByte(SerialPort1.ReadByte)
 				If RxReceivedCount <= UBound(RxBuffer) Then
-					RxBuffer(RxReceivedCount) = CByte(SerialPort1.ReadByte)
+					RxBuffer(RxReceivedCount) = RxByte
 					RxReceivedCount = RxReceivedCount + 1
                 End If
             Loop

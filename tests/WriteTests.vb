@@ -68,6 +68,20 @@ Public Class WriteTests
     End Sub
 
     <Fact>
+    Public Sub AnswersBeyondTheReceiveBufferAreStillRead()
+        Using Unit As New Device
+            WithMain(Sub(Main, Dialogs)
+                         Assert.True(subEnterBootLoader())
+                         Dim Frames() As Byte = Enumerable.Repeat(New Byte() {&H41, 0, 0, 0, 0, 0, 0, 0, &H41}, 400).SelectMany(Function(Frame) Frame).ToArray
+                         Main.SerialPort1.Write(Frames, 0, Frames.Length)
+                         Assert.True(Threading.SpinWait.SpinUntil(Function() Main.SerialPort1.BytesToRead = 400, 5000))
+                         Assert.True(Threading.Tasks.Task.Run(Sub() Main.SerialPort1_DataReceived(Main.SerialPort1, Nothing)).Wait(5000))
+                         Assert.Equal(0, Main.SerialPort1.BytesToRead)
+                     End Sub)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub APortThatCannotBeOpenedFailsAfterThreeTries()
         Using Unit As New Device
             WithMain(Sub(Main, Dialogs)
