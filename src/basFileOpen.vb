@@ -38,7 +38,8 @@ Module basFileOpen
         ReDim RomData(0)
         RomData(0).AddPage(0, PageSize)
         RomData(0).SectorStartAddress = 0
-        Dim FileRead = New StreamReader(FileName)
+        ' The file is read whole and closed at once, so an error below leaves it free.
+        Dim FileRead = New StringReader(File.ReadAllText(FileName))
 
         Do
             StrBuff = FileRead.ReadLine()
@@ -106,8 +107,9 @@ L0:
             RomData(i).SectorStartAddress = SizeInfo.Sector(i).SectorStartAddress
         Next
 
-        ' There is no error handler here, so a read or parse error reaches the caller.
-        Dim FileRead As New StreamReader(FileName)
+        ' There is no error handler here, so a read or parse error reaches the caller. The file
+        ' is read whole and closed at once, so such an error leaves it free.
+        Dim FileRead As New StringReader(File.ReadAllText(FileName))
         StrBuff = ""
 
         Do
@@ -351,7 +353,8 @@ L0:
 
     Public Function fncFileOpenPID(ByRef FileName As String) As Boolean
         Dim StrBuff As String = ""
-        Dim FileRead = New StreamReader(FileName)
+        ' The file is read whole and closed at once, so an error below leaves it free.
+        Dim FileRead = New StringReader(File.ReadAllText(FileName))
         Dim StrSplit() As String
         Dim StrSplit1() As String
         Dim StrSplit2() As String
@@ -509,7 +512,8 @@ L0:
         Next
         Dim SizeEver As Integer
         Dim tmpDataRow As DataRow
-        Dim SR As StreamReader = New StreamReader(FileName)
+        ' The file is read whole and closed at once, so an error below leaves it free.
+        Dim SR As StringReader = New StringReader(File.ReadAllText(FileName))
         StrBuff = ""
         SizeEver = 0
         '先將檔案讀到底

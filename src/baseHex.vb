@@ -38,7 +38,8 @@ Public Class baseHex
             HexTable.Columns.Add(Position.ToString)
         Next
 
-        Dim sr As New IO.StreamReader(FileName)
+        ' The file is read whole and closed at once, so an error below leaves it free.
+        Dim sr As New IO.StringReader(IO.File.ReadAllText(FileName))
         Dim Eof As String = ""
         CheckSum = 0
 

@@ -14,6 +14,7 @@ Public Class HexViewTests
                            Assert.Same(basComm.HexTable, Viewer.HexView.DataSource)
                            Assert.Equal(5, basComm.HexTable.Rows.Count)
                            Assert.Equal("0708090A0B0C0D0E0F10111213141516", String.Concat(Enumerable.Range(0, 16).Select(Function(i) basComm.HexTable.Rows(1)(i.ToString))))
+                           File.Open(Dialogs.FileToOpen, FileMode.Open, FileAccess.ReadWrite).Dispose()
                            Viewer.Close()
                        End Using
                    End Sub)

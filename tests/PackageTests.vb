@@ -17,6 +17,7 @@ Public Class PackageTests
                          Assert.True(Main.ButtonGo.Enabled)
                          Assert.Equal(PackageFolder, Main.LabelFolderName.Text)
                          Assert.EndsWith("TEST_FPGA_V1.HEXOUT", FirmwareFiles.Fpga)
+                         File.Open(FirmwareFiles.RFE2P, FileMode.Open, FileAccess.ReadWrite).Dispose()
                      End Sub)
         End Using
     End Sub
