@@ -62,13 +62,14 @@ Module basFileOpen
                         tmpSectorP = (tmpAddrs Mod SectorSize) \ PageSize
                         While tmpSectorS > UBound(RomData)
                             ReDim Preserve RomData(UBound(RomData) + 1)
-                            RomData(tmpSectorS).SectorStartAddress = tmpSectorS * SectorSize
-                            RomData(UBound(RomData)).AddPage(tmpSectorS * SectorSize + tmpSectorP * PageSize, PageSize)
+                            RomData(UBound(RomData)).SectorStartAddress = UBound(RomData) * SectorSize
+                            RomData(UBound(RomData)).AddPage(UBound(RomData) * SectorSize, PageSize)
                         End While
-                        ' Pages are only appended to the last sector, one at a time, until the
+                        ' Each new sector starts with its first page. Pages are appended to the
+                        ' byte's sector, one at a time and each at its own address, until the
                         ' wanted page index exists there.
-                        While tmpSectorP > UBound(RomData(UBound(RomData)).PageData)
-                            RomData(UBound(RomData)).AddPage(tmpSectorS * SectorSize + tmpSectorP * PageSize, PageSize)
+                        While tmpSectorP > UBound(RomData(tmpSectorS).PageData)
+                            RomData(tmpSectorS).AddPage(tmpSectorS * SectorSize + (UBound(RomData(tmpSectorS).PageData) + 1) * PageSize, PageSize)
                         End While
                         RomData(tmpSectorS).PageData(tmpSectorP).SendData(tmpAddrs - (tmpSectorS * SectorSize + tmpSectorP * PageSize)) = Val("&H" + Mid(StrBuff, 10 + (i * 2), 2) + "&")
                     Next

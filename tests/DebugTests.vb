@@ -6,8 +6,8 @@ Public Class DebugTests
     ''' Loads the test package and switches debug mode on, as Ctrl and a double-click on the folder
     ''' label do.
     ''' </summary>
-    Private Shared Sub LoadInDebugMode(Main As Main_Renamed)
-        SelectFolder(Main, PackageFolder)
+    Private Shared Sub LoadInDebugMode(Main As Main_Renamed, Optional Folder As String = Nothing)
+        SelectFolder(Main, If(Folder, PackageFolder))
         DebugMode = True
         Main.ButtonRead.Visible = True
     End Sub
@@ -28,6 +28,23 @@ Public Class DebugTests
                          Assert.Equal(DataLines("SEND_TEST_CPU_V1.txt"), DataLines("READ_TEST_CPU_V1.txt"))
                          Assert.True(File.Exists("READ_TEST_FPGA_V1.txt"))
                          Assert.True(Main.CheckBoxCPU.Enabled)
+                     End Sub)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnFpgaImageBeyondTheFirstSectorsIsLoadedPageByPage()
+        Dim Folder As String = CopyPackage("_FPGA_")
+        File.WriteAllLines(Path.Combine(Folder, "TEST_FPGA_V1.HEXOUT"), {":020000040002F8", ":10030000000102030405060708090A0B0C0D0E0F75", ":00000001FF"})
+        Using Unit As New Device
+            WithMain(Sub(Main, Dialogs)
+                         LoadInDebugMode(Main, Folder)
+                         Main.CheckBoxBootLoader.Checked = True
+                         Main.ButtonRead.PerformClick()
+                         Assert.StartsWith("Read rom data is complete.", Dialogs.Messages.Last)
+                         Dim Addresses() As String = DataLines("SEND_TEST_FPGA_V1.txt").Where(Function(Line) Not Line.StartsWith("Sector")).Select(Function(Line) Line.Substring(0, 8)).ToArray
+                         Assert.Equal(Addresses.Distinct, Addresses)
+                         Assert.Contains("00020300 : 000102030405060708090A0B0C0D0E0F", DataLines("SEND_TEST_FPGA_V1.txt"))
                      End Sub)
         End Using
     End Sub
