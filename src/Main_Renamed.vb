@@ -514,7 +514,7 @@ Partial Friend Class Main_Renamed
     Private Sub PortNumber_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PortNumber.SelectedIndexChanged
 
         If FirmwareFiles.PackageID IsNot Nothing Then
-            If FirmwareFiles.PackageID.Contains(DWLPort(PortNumber.SelectedIndex).PID) Then
+            If FirmwareFiles.PackageID.ToUpper.Contains(DWLPort(PortNumber.SelectedIndex).PID) Then
                 ButtonGo.Enabled = True
                 ButtonRead.Enabled = True
             Else
