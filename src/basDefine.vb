@@ -216,8 +216,8 @@ Module basDefine
 
     Public Const DEF_DSP_ROM_SIZE As Integer = &H100000
     Public Const DEF_DSP_SECTOR_SIZE As Integer = &H1000
-    Public Const DEF_DSP_PAGE_SIZE As Integer = &H70000
-    Public Const DEF_DSP_CHECKSUM As Integer = DEF_DSP_PAGE_SIZE
+    Public Const DEF_DSP_PAGE_SIZE As Integer = &H100
+    Public Const DEF_DSP_CHECKSUM As Integer = &H70000
 
     Public Const DEF_CPU_PAGE_SIZE As Integer = &H100
     Public Const DEF_CPU_SECTOR_SIZE As Integer = &H1000

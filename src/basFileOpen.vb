@@ -411,19 +411,19 @@ L0:
                     End Select
 
                 Case "FPGA_ROM_SIZE"
-                    If Val(Trim(StrSplit(1))) <> 0 Then
+                    If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeFpga.Rom = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
                         SizeFpga.Rom = &H80000
                     End If
                 Case "FPGA_SECTOR_SIZE"
-                    If Val(Trim(StrSplit(1))) <> 0 Then
+                    If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeFpga.Sector = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
                         SizeFpga.Sector = &H10000
                     End If
                 Case "FPGA_PAGE_SIZE"
-                    If Val(Trim(StrSplit(1))) <> 0 Then
+                    If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeFpga.Page = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
                         SizeFpga.Page = 256
@@ -435,23 +435,23 @@ L0:
                         SizeFpga.Checksum = &H0
                     End If
                 Case "DSP_ROM_SIZE"
-                    If Val(Trim(StrSplit(1))) <> 0 Then
+                    If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeDsp.Rom = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
                         SizeDsp.Rom = &H100000
                     End If
                 Case "DSP_SECTOR_SIZE"
-                    If Val(Trim(StrSplit(1))) <> 0 Then
+                    If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeDsp.Sector = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
                         SizeDsp.Sector = &H1000
                     End If
 
                 Case "DSP_PAGE_SIZE"
-                    If Val(Trim(StrSplit(1))) <> 0 Then
+                    If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeDsp.Page = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeDsp.Page = &H70000
+                        SizeDsp.Page = &H100
                     End If
                 Case "DSP_CHECK_SUM"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
