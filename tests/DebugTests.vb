@@ -42,9 +42,10 @@ Public Class DebugTests
                          Main.CheckBoxBootLoader.Checked = True
                          Main.ButtonRead.PerformClick()
                          Assert.StartsWith("Read rom data is complete.", Dialogs.Messages.Last)
-                         Dim Addresses() As String = DataLines("SEND_TEST_FPGA_V1.txt").Where(Function(Line) Not Line.StartsWith("Sector")).Select(Function(Line) Line.Substring(0, 8)).ToArray
+                         Dim Sent() As String = DataLines("SEND_TEST_FPGA_V1.txt")
+                         Dim Addresses() As String = Sent.Where(Function(Line) Not Line.StartsWith("Sector")).Select(Function(Line) Line.Substring(0, 8)).ToArray
                          Assert.Equal(Addresses.Distinct, Addresses)
-                         Assert.Contains("00020300 : 000102030405060708090A0B0C0D0E0F", DataLines("SEND_TEST_FPGA_V1.txt"))
+                         Assert.Contains("00020300 : 000102030405060708090A0B0C0D0E0F", Sent)
                      End Sub)
         End Using
     End Sub
