@@ -72,8 +72,7 @@ Partial Friend Class Main_Renamed
     ''' AppFolder is the process working directory, which can differ from the executable's folder.
     ''' </summary>
     Private Sub Main_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Me.Text = ""
-        Me.Text = Me.Text & "UWP 3rd Flash Write Ver.0.40a (140113a)"
+        Me.Text = STR_CAPTION
 
 
         AppFolder = System.IO.Directory.GetCurrentDirectory
@@ -531,9 +530,7 @@ Partial Friend Class Main_Renamed
     Private Sub LabelFolderName_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LabelFolderName.MouseDoubleClick
         If (Control.ModifierKeys And Keys.Control) = Keys.Control Then
             If DebugMode = False Then
-                Me.Text = ""
-                Me.Text = Me.Text & "UWP 3rd Flash Write Ver.0.40a (140113a)"
-                Me.Text = Me.Text & "  -- Debug Mode --"
+                Me.Text = STR_CAPTION & "  -- Debug Mode --"
                 ButtonRead.Visible = True
                 CheckBoxCPU.Enabled = True
                 CheckBoxBootLoader.Enabled = True
@@ -541,8 +538,7 @@ Partial Friend Class Main_Renamed
                 CheckBoxEEPROM.Enabled = False
                 DebugMode = True
             Else
-                Me.Text = ""
-                Me.Text = Me.Text & "UWP 3rd Flash Write Ver.0.40a (140113a)"
+                Me.Text = STR_CAPTION
                 ButtonRead.Visible = False
                 If FirmwareFiles.Cpu IsNot Nothing Then
                     CheckBoxCPU.Enabled = True

@@ -98,8 +98,8 @@ Module basMsg
         ' Bring the main window to the front first, so the dialog, owned by it, shows over it and
         ' not behind another window.
         Main_Renamed.Activate()
-        ' strCaption becomes the message text; the window title is always the fixed string.
-        Dim ret As DialogResult = MessageBox.Show(Main_Renamed, strCaption, "UWP 3rd Flash Write Ver.0.40a (140113a)", intBut, intIcn)
+        ' strCaption becomes the message text; the window title is always STR_CAPTION.
+        Dim ret As DialogResult = MessageBox.Show(Main_Renamed, strCaption, STR_CAPTION, intBut, intIcn)
 
         Return ret
     End Function
