@@ -83,7 +83,7 @@ Module basFileOpen
             End Select
         Loop
         FileRead.Close()
-        If DebugMode Then subRomData2TextFile(0, RomData, FileName)
+        If DebugMode Then subRomData2TextFile(DBG.WRITE_SEND_DATA, RomData, FileName)
         Return True
 L0:
         MsgBox(Err.Description)
@@ -161,7 +161,7 @@ L0:
             End Select
         Loop
         FileRead.Close()
-        If DebugMode Then subRomData2TextFile(0, RomData, FileName)
+        If DebugMode Then subRomData2TextFile(DBG.WRITE_SEND_DATA, RomData, FileName)
         Return True
     End Function
 
@@ -297,10 +297,10 @@ L0:
         Dim n As Integer
         Dim j As Integer
 
-        ' Mode 0 dumps SendData to a SEND_ file and mode 1 dumps ReadData to a READ_ file. Any
-        ' other mode writes nothing.
+        ' WRITE_SEND_DATA dumps SendData to a SEND_ file and WRITE_READ_DATA dumps ReadData to a READ_
+        ' file. Any other mode writes nothing.
         Select Case Mode
-            Case 0
+            Case DBG.WRITE_SEND_DATA
                 PagWrite = New StreamWriter(AppFolder + "\SEND_" & tmpFn1.Replace(tmpFn2, "txt"), False, System.Text.Encoding.Default)
                 For i = 0 To UBound(RomData)
                     PagWrite.WriteLine("Sector : " & i.ToString & " / Start address : " & Right("00000000" & Hex(RomData(i).SectorStartAddress), 8))
@@ -325,7 +325,7 @@ L0:
                 Next
                 PagWrite.Close()
 
-            Case 1
+            Case DBG.WRITE_READ_DATA
                 PagWrite = New StreamWriter(AppFolder + "\READ_" & tmpFn1.Replace(tmpFn2, "txt"), False, System.Text.Encoding.Default)
                 For i = 0 To UBound(RomData)
                     PagWrite.WriteLine("Sector : " & i.ToString & " / Start address : " & Right("00000000" & Hex(RomData(i).SectorStartAddress), 8))
@@ -371,7 +371,7 @@ L0:
         SizeFpga.Checksum = &H70000
         SizeFpga.ChecksumAns = &H70000
 
-        SizeDsp.Checksum = &H70000
+        SizeDsp.Checksum = DEF_DSP_CHECKSUM
         SizeDsp.ChecksumAns = &H70000
 
         fncFileOpenPID = True
@@ -414,50 +414,50 @@ L0:
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeFpga.Rom = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeFpga.Rom = &H80000
+                        SizeFpga.Rom = DEF_FPGA_ROM_SIZE
                     End If
                 Case "FPGA_SECTOR_SIZE"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeFpga.Sector = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeFpga.Sector = &H10000
+                        SizeFpga.Sector = DEF_FPGA_SECTOR_SIZE
                     End If
                 Case "FPGA_PAGE_SIZE"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeFpga.Page = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeFpga.Page = 256
+                        SizeFpga.Page = DEF_FPGA_PAGE_SIZE
                     End If
                 Case "FPGA_CHECK_SUM"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeFpga.Checksum = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeFpga.Checksum = &H0
+                        SizeFpga.Checksum = DEF_FPGA_CHECKSUM
                     End If
                 Case "DSP_ROM_SIZE"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeDsp.Rom = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeDsp.Rom = &H100000
+                        SizeDsp.Rom = DEF_DSP_ROM_SIZE
                     End If
                 Case "DSP_SECTOR_SIZE"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeDsp.Sector = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeDsp.Sector = &H1000
+                        SizeDsp.Sector = DEF_DSP_SECTOR_SIZE
                     End If
 
                 Case "DSP_PAGE_SIZE"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeDsp.Page = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeDsp.Page = &H100
+                        SizeDsp.Page = DEF_DSP_PAGE_SIZE
                     End If
                 Case "DSP_CHECK_SUM"
                     If Val("&H" + Trim(StrSplit(1))) <> 0 Then
                         SizeDsp.Checksum = CInt(Val("&H" + Trim(StrSplit(1))))
                     Else
-                        SizeDsp.Checksum = &H70000
+                        SizeDsp.Checksum = DEF_DSP_CHECKSUM
                     End If
                 Case "CPU_SECTOR"
                     '格式:Sector=XXXXXX,XXXXXX,XXXXXX,Notr,Nof
