@@ -56,11 +56,10 @@ Partial Friend Class Main_Renamed
     Private Sub Main_Renamed_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             '何らかのドロップされたものがある
-            Dim s() As String, Name1 As String
+            Dim s() As String
             s = e.Data.GetData(DataFormats.FileDrop)
             If s.Length() = 1 Then
                 'ファイルまたはフォルダがドロップされた
-                Name1 = s(0)
                 If System.IO.Directory.Exists(s(0)) Then
                     e.Effect = DragDropEffects.Move
                 End If

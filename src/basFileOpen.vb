@@ -23,7 +23,6 @@ Module basFileOpen
     Public Function fncFileOpenHex(FileName As String, ByRef RomData() As basDefine.stSectorData, SectorSize As Integer, PageSize As Integer) As Boolean
         Dim StrBuff As String = ""
         Dim i As Short
-        Dim j As Integer
         Dim tmpAddrs As Integer
         Dim tmpType As Short = 0
         Dim tmpAddrStart As Integer = 0

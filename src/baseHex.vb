@@ -40,7 +40,6 @@ Public Class baseHex
 
         ' The file is read whole and closed at once, so an error below leaves it free.
         Dim sr As New IO.StringReader(IO.File.ReadAllText(FileName))
-        Dim Eof As String = ""
         CheckSum = 0
 
         ' Read Hex File 
