@@ -27,8 +27,8 @@ Module basFileOpen
         Dim tmpType As Short = 0
         Dim tmpAddrStart As Integer = 0
         Dim tmpDataLen As Short = 0
-        Dim tmpSectorS As Integer = 0
-        Dim tmpSectorP As Integer = 0
+        Dim tmpSectorIndex As Integer = 0
+        Dim tmpPageIndex As Integer = 0
         Dim tmpUpAddr As Integer = 0
         ' Any failure, such as a missing file or a malformed line, shows the error text and
         ' returns False.
@@ -56,10 +56,10 @@ Module basFileOpen
                     For i = 0 To tmpDataLen - 1
                         tmpAddrs = tmpAddrStart + i
                         'Sector
-                        tmpSectorS = tmpAddrs \ SectorSize
+                        tmpSectorIndex = tmpAddrs \ SectorSize
                         'Page
-                        tmpSectorP = (tmpAddrs Mod SectorSize) \ PageSize
-                        While tmpSectorS > UBound(RomData)
+                        tmpPageIndex = (tmpAddrs Mod SectorSize) \ PageSize
+                        While tmpSectorIndex > UBound(RomData)
                             ReDim Preserve RomData(UBound(RomData) + 1)
                             RomData(UBound(RomData)).SectorStartAddress = UBound(RomData) * SectorSize
                             RomData(UBound(RomData)).AddPage(UBound(RomData) * SectorSize, PageSize)
@@ -67,10 +67,10 @@ Module basFileOpen
                         ' Each new sector starts with its first page. Pages are appended to the
                         ' byte's sector, one at a time and each at its own address, until the
                         ' wanted page index exists there.
-                        While tmpSectorP > UBound(RomData(tmpSectorS).PageData)
-                            RomData(tmpSectorS).AddPage(tmpSectorS * SectorSize + (UBound(RomData(tmpSectorS).PageData) + 1) * PageSize, PageSize)
+                        While tmpPageIndex > UBound(RomData(tmpSectorIndex).PageData)
+                            RomData(tmpSectorIndex).AddPage(tmpSectorIndex * SectorSize + (UBound(RomData(tmpSectorIndex).PageData) + 1) * PageSize, PageSize)
                         End While
-                        RomData(tmpSectorS).PageData(tmpSectorP).SendData(tmpAddrs - (tmpSectorS * SectorSize + tmpSectorP * PageSize)) = Val("&H" + Mid(StrBuff, 10 + (i * 2), 2) + "&")
+                        RomData(tmpSectorIndex).PageData(tmpPageIndex).SendData(tmpAddrs - (tmpSectorIndex * SectorSize + tmpPageIndex * PageSize)) = Val("&H" + Mid(StrBuff, 10 + (i * 2), 2) + "&")
                     Next
 
                 ' An end-of-file record does not stop reading. Any lines after it are still
@@ -358,8 +358,8 @@ L0:
         Dim StrSplit() As String
         Dim StrSplit1() As String
         Dim StrSplit2() As String
-        Dim sis As Integer
-        sis = 0
+        Dim SectorCount As Integer
+        SectorCount = 0
 
         ' The channel-plan range, the CPU sector table and the checksums are reset for each file.
         ' Other settings keep their earlier values when a key is absent.
@@ -470,7 +470,7 @@ L0:
                                         Convert.ToInt32(Trim(StrSplit1(2)), 16),
                                         CBool(Trim(StrSplit1(3))),
                                         CBool(Trim(StrSplit1(4))))
-                        sis = sis + 1
+                        SectorCount = SectorCount + 1
                     End If
                 Case "RFE2P_SECTOR"
                     '格式:Sector=XXXXXX,XXXXXX
@@ -485,21 +485,21 @@ L0:
             End Select
         End While
         ' If no CPU_SECTOR line was accepted, the load fails.
-        If sis = 0 Then fncFileOpenPID = False
+        If SectorCount = 0 Then fncFileOpenPID = False
         FileRead.Close()
     End Function
 
     Public Function fncFileOpenRFE2P(ByVal FileName As String) As Boolean
         Dim StrBuff As String
-        Dim RFE2P As String
+        Dim EndAddrs As String
         ' A missing file leaves HexTable unchanged and keeps the channel plan option off.
         If File.Exists(FileName) = False Then
             MessageBox.Show(FileName + vbCrLf + "File Not Found!!", "File", MessageBoxButtons.OK, MessageBoxIcon.Hand)
             Return False
         End If
 
-        Dim StrSofs As String = ""
-        RFE2P = ""
+        Dim StartAddrs As String = ""
+        EndAddrs = ""
         Dim tmpDataTable As DataTable
         Dim I As Short
         tmpDataTable = New DataTable("Hex")
@@ -510,12 +510,12 @@ L0:
         For I = 0 To 42 Step 1
             tmpDataTable.Columns.Add(I.ToString)
         Next
-        Dim SizeEver As Integer
+        Dim CheckSum As Integer
         Dim tmpDataRow As DataRow
         ' The file is read whole and closed at once, so an error below leaves it free.
         Dim SR As StringReader = New StringReader(File.ReadAllText(FileName))
         StrBuff = ""
-        SizeEver = 0
+        CheckSum = 0
         '先將檔案讀到底
         While True
             StrBuff = SR.ReadLine
@@ -529,11 +529,11 @@ L0:
                 tmpDataRow(0) = StrBuff.Substring(3, 4)
                 tmpDataRow(1) = StrBuff.Substring(3, 2)
                 tmpDataRow(2) = StrBuff.Substring(5, 2)
-                If StrSofs = "" Then StrSofs = tmpDataRow(0)
-                RFE2P = tmpDataRow(0)
-                SizeEver = Convert.ToInt16(StrBuff.Substring(1, 2), 16)
-                SizeEver = SizeEver + Convert.ToInt16(StrBuff.Substring(3, 2), 16)
-                SizeEver = SizeEver + Convert.ToInt16(StrBuff.Substring(5, 2), 16)
+                If StartAddrs = "" Then StartAddrs = tmpDataRow(0)
+                EndAddrs = tmpDataRow(0)
+                CheckSum = Convert.ToInt16(StrBuff.Substring(1, 2), 16)
+                CheckSum = CheckSum + Convert.ToInt16(StrBuff.Substring(3, 2), 16)
+                CheckSum = CheckSum + Convert.ToInt16(StrBuff.Substring(5, 2), 16)
                 ' Data bytes start at character 9 (0-based) and fill columns 3 to 18. When
                 ' StrIndex reaches 19, the checksum at character 41 goes into column 20, leaving
                 ' column 19 empty.
@@ -541,7 +541,7 @@ L0:
                 While True
                     If StrIndex <> &H13 Then
                         tmpDataRow(StrIndex) = StrBuff.Substring(I, 2)
-                        SizeEver = SizeEver + Convert.ToInt16(tmpDataRow(StrIndex), 16)
+                        CheckSum = CheckSum + Convert.ToInt16(tmpDataRow(StrIndex), 16)
                         StrIndex += 1
                         I += 2
                         If I > &H2A Then Exit While
