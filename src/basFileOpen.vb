@@ -296,8 +296,8 @@ L0:
         Dim n As Integer
         Dim j As Integer
 
-        ' WRITE_SEND_DATA dumps SendData to a SEND_ file and WRITE_READ_DATA dumps ReadData to a READ_
-        ' file. Any other mode writes nothing.
+        ' WRITE_SEND_DATA dumps SendData to a SEND_ file and WRITE_READ_DATA dumps ReadData to a
+        ' READ_ file. Any other mode writes nothing.
         Select Case Mode
             Case DBG.WRITE_SEND_DATA
                 PagWrite = New StreamWriter(AppFolder + "\SEND_" & tmpFn1.Replace(tmpFn2, "txt"), False, System.Text.Encoding.Default)
